@@ -132,6 +132,7 @@ Module JK_ImportVAT_XLS7
                 _form.Button_Zapisz.text = "Rozpocznij import, liczba dokumentów: " & _Dokumenty.Dokumenty_VAT.Length
 
             Catch ex As Exception
+                excelConnection?.Dispose()
                 JK_Progres_Ukryj(JK_Progres)
                 JK_Komunikat(JK_Funkcje_Graficzne._Tlo.Czerwone, JK_Funkcje_Graficzne._Ikona.Cyrkiel_i_ekierka, "Błąd", ex.Message, "", JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
             End Try

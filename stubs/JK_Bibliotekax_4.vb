@@ -92,17 +92,12 @@ End Module
 
 Public Class JK_Progress
     Inherits Form
-    Public Sub New()
-        Size = New Size(300, 60)
-        Controls.Add(New ProgressBar With {.Style = ProgressBarStyle.Marquee, .Dock = DockStyle.Fill})
-    End Sub
 End Class
 
 Public Module Module_jk_progres
     Public Sub JK_Progres_Pokaz_Center_Form(form As Form, progres As JK_Progress)
         progres.Show()
         progres.Location = New Point(form.Left + (form.Width - progres.Width) \ 2, form.Top + (form.Height - progres.Height) \ 2)
-        progres.Refresh()
     End Sub
     Public Sub JK_Progres_Ukryj(progres As JK_Progress)
         progres.Hide()
@@ -123,7 +118,7 @@ Public Class JKDGV_Class
     Public Sub Odswiez_DGV(flaga As Boolean, dokumenty() As JK_Struktury.Dokument_VAT_Class, flaga2 As Boolean)
         Tabela.Clear()
         For Each d In dokumenty
-            Tabela.Rows.Add(d.NrDokumentu, d.DataWystawienia, d.DataOperacji, Trim(d.Podmiot.Nazwa1 & " " & d.Podmiot.Nazwa2 & " " & d.Podmiot.Nazwa3), d.Podmiot.Kraj, d.Podmiot.NIP,
+            Tabela.Rows.Add(d.NrDokumentu, d.DataWystawienia, d.DataOperacji, d.Podmiot.Nazwa1 & d.Podmiot.Nazwa2 & d.Podmiot.Nazwa3, d.Podmiot.Kraj, d.Podmiot.NIP,
                             d.Podmiot.Adres.Miasto, d.RodzajTransakcji, d.Termin, d.Pozycje.Sum(Function(p) p.Netto), d.Waluta, d.Kategoria_Opis)
         Next
     End Sub

@@ -4,13 +4,19 @@ Imports ExcelDataReader
 
 Namespace Data.OleDb
     Public Class OleDbConnection
-        Friend Plik As String
+        Friend Plik As IO.Stream, Sciezka As String
         Public Sub New(polaczenie As String)
-            Plik = Regex.Match(polaczenie, "Data Source=([^;]*)").Groups(1).Value
+            Sciezka = Regex.Match(polaczenie, "Data Source=([^;]*)").Groups(1).Value
         End Sub
-        Public Sub Open() : End Sub
-        Public Sub Close() : End Sub
-        Public Sub Dispose() : End Sub
+        Public Sub Open()
+            Plik = IO.File.OpenRead(Sciezka)
+        End Sub
+        Public Sub Close()
+            Plik?.Dispose()
+        End Sub
+        Public Sub Dispose()
+            Close()
+        End Sub
     End Class
 
     Public Class OleDbCommand
@@ -29,22 +35,21 @@ Namespace Data.OleDb
         Public Sub Fill(tabela As DataTable)
             Dim zapytanie = Regex.Match(Polecenie.Zapytanie, "SELECT +(TOP +(\d+))? *\* FROM \[(.*)\$\]")
             Dim ile = zapytanie.Groups(2).Value, arkusz = zapytanie.Groups(3).Value
-            Using plik = IO.File.OpenRead(Polecenie.Polaczenie.Plik), czytnik = ExcelReaderFactory.CreateReader(plik)
-                While czytnik.Name <> arkusz
-                    If Not czytnik.NextResult Then Throw New Exception("Brak arkusza " & arkusz)
-                End While
-                czytnik.Read()
+            Dim czytnik = ExcelReaderFactory.CreateReader(Polecenie.Polaczenie.Plik)
+            While czytnik.Name <> arkusz
+                If Not czytnik.NextResult Then Throw New Exception("Brak arkusza " & arkusz)
+            End While
+            czytnik.Read()
+            For i = 0 To czytnik.FieldCount - 1
+                tabela.Columns.Add(czytnik.GetValue(i) & "")
+            Next
+            While (ile = "" OrElse tabela.Rows.Count < CInt(ile)) AndAlso czytnik.Read
+                Dim wiersz = tabela.NewRow
                 For i = 0 To czytnik.FieldCount - 1
-                    tabela.Columns.Add(czytnik.GetValue(i) & "")
+                    If czytnik.GetValue(i) IsNot Nothing Then wiersz(i) = czytnik.GetValue(i).ToString
                 Next
-                While (ile = "" OrElse tabela.Rows.Count < CInt(ile)) AndAlso czytnik.Read
-                    Dim wiersz = tabela.NewRow
-                    For i = 0 To czytnik.FieldCount - 1
-                        If czytnik.GetValue(i) IsNot Nothing Then wiersz(i) = czytnik.GetValue(i).ToString
-                    Next
-                    tabela.Rows.Add(wiersz)
-                End While
-            End Using
+                tabela.Rows.Add(wiersz)
+            End While
         End Sub
         Public Sub Dispose() : End Sub
     End Class

@@ -1,7 +1,7 @@
 Imports JK_ImportVAT_XLS7
 
 Module Testy
-    Dim Blad, Anuluj As Boolean
+    Dim Blad, Anuluj As Boolean, Plik = AppDomain.CurrentDomain.BaseDirectory & "faktury.xlsx"
 
     Sub Main()
         My.Application.ChangeCulture("pl-PL")
@@ -25,7 +25,7 @@ Module Testy
             If o.Text = "Błąd" Then
                 Blad = True : o.Close()
             ElseIf o.Visible AndAlso o.AcceptButton IsNot Nothing Then
-                If Anuluj Then o.CancelButton.PerformClick() Else o.ActiveControl.Text = AppDomain.CurrentDomain.BaseDirectory & "faktury.xlsx" : o.AcceptButton.PerformClick()
+                If Anuluj Then o.CancelButton.PerformClick() Else o.ActiveControl.Text = Plik : o.AcceptButton.PerformClick()
             End If
         Next
     End Sub
@@ -67,5 +67,7 @@ Module Testy
     Sub Netto_nie_liczba()
         Dim f = Wczytaj("Bledne")
         Rowne("True False", $"{Blad} {f.Button_Zapisz.Enabled}")
+        Wczytaj("Brak")
+        IO.File.OpenWrite(Plik).Dispose()
     End Sub
 End Module
