@@ -1,7 +1,7 @@
 Imports JK_ImportVAT_XLS7
 
 Module Testy
-    Dim Blad, Anuluj As Boolean, Plik = AppDomain.CurrentDomain.BaseDirectory & "faktury.xlsx"
+    Dim Blad, Anuluj As Boolean, Plik As String = AppDomain.CurrentDomain.BaseDirectory & "faktury.xlsx"
 
     Sub Main()
         My.Application.ChangeCulture("pl-PL")
