@@ -36,8 +36,8 @@ Module JK_ImportVAT_XLS7
                 Dim ConString As String
                 ' HDR=Yes takes the first sheet row as column names such as "Numer" and "netto".
                 ' IMEX=1 reads mixed-type columns as text.
-                ConString = ("Provider=Microsoft.ACE.OLEDB.12.0;" &
-                      ("Data Source=" & (fn.FileName & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=1""")))
+                ConString = "Provider=Microsoft.ACE.OLEDB.12.0;" &
+                      "Data Source=" & fn.FileName & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=1"""
 
 
                 excelConnection = New Data.OleDb.OleDbConnection(
