@@ -73,15 +73,12 @@ Module JK_ImportVAT_XLS7
                         _Doc_VAT.TypRejestru = JK_Struktury.Dokument_VAT_Class._TypRejestru.Sprzedaż
                         _Doc_VAT.Rejestr = "Sprzedaż"
 
-                        Dim _data As Date?
                         If (row.Item("wystawienia") & "").ToString.Trim <> "" Then
-                            _data = JK_Data_Parse(row.Item("wystawienia") & "", "")
-                            _Doc_VAT.DataWystawienia = _data
+                            _Doc_VAT.DataWystawienia = JK_Data_Parse(row.Item("wystawienia") & "", "")
                         End If
 
                         If (row.Item("dostawy") & "").ToString.Trim <> "" Then
-                            _data = JK_Data_Parse(row.Item("dostawy") & "", "")
-                            _Doc_VAT.DataOperacji = _data
+                            _Doc_VAT.DataOperacji = JK_Data_Parse(row.Item("dostawy") & "", "")
                         End If
                         _Doc_VAT.Podmiot.Nazwa_rozbij_na_123((row.Item("Nazwa") & "").ToString.Trim)
                         _Doc_VAT.Podmiot.NIP_rozbij_na_NIP_i_kraj((row.Item("NIP") & "").ToString.Trim)
