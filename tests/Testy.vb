@@ -6,7 +6,8 @@ Module Testy
     Sub Main()
         My.Application.ChangeCulture("pl-PL")
         Dim zle = 0
-        For Each test In New Action() {AddressOf Wczytanie_faktur, AddressOf Wersja_demo, AddressOf Anulowanie, AddressOf Netto_nie_liczba}
+        Dim testy As Action() = {AddressOf Wczytanie_faktur, AddressOf Wersja_demo, AddressOf Anulowanie, AddressOf Netto_nie_liczba}
+        For Each test In testy
             Try
                 test()
                 Console.WriteLine("ok   " & test.Method.Name)
@@ -15,7 +16,7 @@ Module Testy
                 zle += 1
             End Try
         Next
-        Console.WriteLine($"{4 - zle} passed, {zle} failed")
+        Console.WriteLine($"{testy.Length - zle} passed, {zle} failed")
         Environment.Exit(zle)
     End Sub
 
